@@ -131,7 +131,7 @@ Public Class NewMessage
             Response.End
         end if
 
-        if Not IsNumeric(MHeadPic) or (MHeadPic < 1 or MHeadPic > 12) then
+        if Not IsNumeric(MHeadPic) OrElse (MHeadPic < 1 or MHeadPic > 12) then
             MHeadPic = 1
         End if
 
@@ -320,7 +320,7 @@ Public Class NewMessage
                     Response.Write("<script>alert('修改成功!');history.back();</script>")
                     Response.End
                 end if
-            Catch ex as Exception
+            Catch ex as Exception When dr Is Nothing
                 Response.Write("<script>alert('无当前用户!');history.back();</script>")
                 Response.End
             End Try

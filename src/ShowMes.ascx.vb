@@ -52,7 +52,7 @@ Public Class ShowMes
         If (PageCount * PageSize) < RowCount Then
             PageCount = PageCount + 1
         End If
-        PageNo = Request.QueryString("pageNo")
+        If IsNumeric(Request.QueryString("pageNo")) Then PageNo = Request.QueryString("pageNo")
         If (Not IsNumeric(PageNo)) Or PageNo < 1 Then
             PageNo = 1
         End If
