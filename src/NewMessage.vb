@@ -107,7 +107,7 @@ Public Class NewMessage
                 Response.Write("<script>alert('你的IP被禁止!');history.back();</script>")
                 Response.end
             end if
-        Catch ex as Exception
+        Catch ex as Exception When dr Is Nothing
             
         End Try
 
