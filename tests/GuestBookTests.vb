@@ -32,6 +32,11 @@ Public Class GuestBookTests
         Return Regex.Match(MessageTable(html, title), "ShowEdit\(this,(\d+)\)").Groups(1).Value
     End Function
 
+    ' 该主题的留言在首页上的 MesID
+    Private Shared Function ListedId(ByVal browser As Browser, ByVal title As String) As String
+        Return MessageId(browser.GetText("Default.aspx"), title)
+    End Function
+
     Private Shared Function Total(ByVal html As String) As Integer
         Return CInt(Regex.Match(html, "每页15条　共(\d+)条留言").Groups(1).Value)
     End Function
@@ -54,9 +59,10 @@ Public Class GuestBookTests
         Assert.Contains("<a href=""?pageNo=2"">2</a>", page1)
         Assert.True(page1.IndexOf(titles(15)) < page1.IndexOf(titles(14)))
         Assert.Null(MessageTable(page1, titles(0)))
-        Assert.NotNull(MessageTable(browser.GetText("Default.aspx?pageNo=2"), titles(0)))
+        Dim page2 As String = browser.GetText("Default.aspx?pageNo=2")
+        Assert.NotNull(MessageTable(page2, titles(0)))
 
-        Dim id As String = MessageId(browser.GetText("Default.aspx?pageNo=2"), titles(0))
+        Dim id As String = MessageId(page2, titles(0))
         browser.GetText("DataSql.aspx?action=TopajaxReturn&ID=" & id)
         Dim pinned As String = browser.GetText("Default.aspx")
         Assert.True(pinned.IndexOf(titles(0)) < pinned.IndexOf(titles(15)))
@@ -122,7 +128,7 @@ Public Class GuestBookTests
     Public Sub EditingChangesTheContentForTheAdministratorOnly()
         Dim browser As Browser = AdminBrowser()
         Dim title As String = browser.Sign()
-        Dim id As String = MessageId(browser.GetText("Default.aspx"), title)
+        Dim id As String = ListedId(browser, title)
         Dim visitor As String = NewBrowser().Post("DataSql.aspx?action=UpajaxContent&ID=" & id, "Content", "游客改的")
         Assert.StartsWith("你当前没有权限", visitor)
         Assert.Equal("", browser.Post("DataSql.aspx?action=UpajaxContent&ID=" & id, "Content", "改过的内容"))
@@ -135,7 +141,7 @@ Public Class GuestBookTests
     Public Sub DeletingRemovesTheMessage()
         Dim browser As Browser = AdminBrowser()
         Dim title As String = browser.Sign()
-        Dim id As String = MessageId(browser.GetText("Default.aspx"), title)
+        Dim id As String = ListedId(browser, title)
         Assert.Equal("删除成功!", browser.GetText("DataSql.aspx?action=DelajaxContent&ID=" & id))
         Assert.Null(MessageTable(browser.GetText("Default.aspx"), title))
     End Sub
@@ -144,7 +150,7 @@ Public Class GuestBookTests
     Public Sub ReplyingShowsTheReplyUnderTheMessage()
         Dim browser As Browser = AdminBrowser()
         Dim title As String = browser.Sign()
-        Dim id As String = MessageId(browser.GetText("Default.aspx"), title)
+        Dim id As String = ListedId(browser, title)
         Assert.Contains("rowspan=1", MessageTable(browser.GetText("Default.aspx"), title))
         browser.Post("DataSql.aspx?action=UpajaxReturn&ID=" & id, "Return", "管理员的回复")
         Dim table As String = MessageTable(browser.GetText("Default.aspx"), title)
@@ -156,7 +162,7 @@ Public Class GuestBookTests
     Public Sub PinningTogglesAndMarksTheMessage()
         Dim browser As Browser = AdminBrowser()
         Dim title As String = browser.Sign("置顶者")
-        Dim id As String = MessageId(browser.GetText("Default.aspx"), title)
+        Dim id As String = ListedId(browser, title)
         Assert.Equal("置顶者<font color=red>(固顶)</font>", browser.GetText("DataSql.aspx?action=TopajaxReturn&ID=" & id))
         Assert.Contains("置顶者<font color=red>(固顶)</font>", MessageTable(browser.GetText("Default.aspx"), title))
         Assert.Equal("置顶者", browser.GetText("DataSql.aspx?action=TopajaxReturn&ID=" & id))
@@ -167,7 +173,7 @@ Public Class GuestBookTests
     Public Sub LockingTheIpStopsSigningUntilUnlocked()
         Dim browser As Browser = AdminBrowser()
         Dim signed As String = browser.Sign()
-        Dim id As String = MessageId(browser.GetText("Default.aspx"), signed)
+        Dim id As String = ListedId(browser, signed)
         Assert.Equal("成功锁定!", browser.GetText("DataSql.aspx?action=LocalpajaxReturn&id=" & id))
         Try
             Dim before As Integer = Total(browser.GetText("Default.aspx"))
