@@ -113,11 +113,11 @@ Public Class ShowMes
         Tstr = Tstr & "	</tr>" & Chr(13)
         Tstr = Tstr & "	 <tr>" & Chr(13)
         Tstr = Tstr & "		<td class=""bottomborder rightborder"" width=""213"" height=""100"" rowspan=" & td & " align=""" & "center" & """ valign=""" & "top" & """><img src=""" & "Public/Face/" & HtmlText(dr("MesHeadPic")) & ".gif" & """ width=""" & "130" & """  alt=""" & "" & """ /><br/>" & HtmlText(dr("MesIP")) & "</td>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"" id=""Content" & i & """ ondblclick=""" & "return ShowEdit(this," & dr("MesID") & ");" & """>" & dr("MesContent") & "</td>" & Chr(13)
+        Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"" id=""Content" & i & """ ondblclick=""" & "return ShowEdit(this," & dr("MesID") & ");" & """>" & HtmlText(dr("MesContent")) & "</td>" & Chr(13)
         Tstr = Tstr & "	</tr>" & Chr(13)
         Tstr = Tstr & "	<tr>" & Chr(13)
         If td = 2 Then
-            Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"">" & dr("MesReturn") & "</td>" & Chr(13)
+            Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"">" & HtmlText(dr("MesReturn")) & "</td>" & Chr(13)
         End If
         Tstr = Tstr & "	</tr>" & Chr(13)
         Tstr = Tstr & "	<tr>" & Chr(13)

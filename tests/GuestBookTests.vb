@@ -72,10 +72,10 @@ Public Class GuestBookTests
     <Fact>
     Public Sub SigningSavesAndListsTheMessageAndRefusesAnEmptyName()
         Dim browser As Browser = NewBrowser()
-        Dim title As String = browser.Sign("签名者")
+        Dim title As String = browser.Sign("签名者", "1 < 2 & 内容 ")
         Dim table As String = MessageTable(browser.GetText("Default.aspx"), title)
         Assert.Contains("签名者", table)
-        Assert.Contains("内容 " & title, table)
+        Assert.Contains(">1 &lt; 2 &amp; 内容 " & title & "</td>", table)
         Assert.Contains("Public/Face/3.gif", table)
         Assert.Contains("127.0.0.1", table)
 
@@ -152,9 +152,9 @@ Public Class GuestBookTests
         Dim title As String = browser.Sign()
         Dim id As String = ListedId(browser, title)
         Assert.Contains("rowspan=1", MessageTable(browser.GetText("Default.aspx"), title))
-        browser.Post("DataSql.aspx?action=UpajaxReturn&ID=" & id, "Return", "管理员的回复")
+        browser.Post("DataSql.aspx?action=UpajaxReturn&ID=" & id, "Return", "管理员的回复 1 < 2")
         Dim table As String = MessageTable(browser.GetText("Default.aspx"), title)
-        Assert.Contains("<td class=""bottomborder"" colspan=""3"">管理员的回复</td>", table)
+        Assert.Contains("<td class=""bottomborder"" colspan=""3"">管理员的回复 1 &lt; 2</td>", table)
         Assert.Contains("rowspan=2", table)
     End Sub
 

@@ -103,9 +103,9 @@ Public Class Browser
     '-- Sign --
     ' 签写一条留言, 主题唯一, 返回主题
     '-- --
-    Public Function Sign(Optional ByVal guest As String = "测试者") As String
+    Public Function Sign(Optional ByVal guest As String = "测试者", Optional ByVal content As String = "内容 ") As String
         Dim title As String = "主题" & Guid.NewGuid.ToString("N").Substring(0, 10)
-        Post("DataSql.aspx?action=New", "Guest", guest, "Title", title, "Email", "a@b.cn", "HomePage", "www.a.com", "Face", "3", "Content", "内容 " & title)
+        Post("DataSql.aspx?action=New", "Guest", guest, "Title", title, "Email", "a@b.cn", "HomePage", "www.a.com", "Face", "3", "Content", content & title)
         Return title
     End Function
 

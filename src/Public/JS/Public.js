@@ -50,10 +50,10 @@ function Check(form) {
 // 编辑留言内容, 成功后换掉单元格里的内容
 //-- --
 function ShowEdit(cell, id) {
-    var content = prompt("编辑留言内容:", cell.innerHTML);
+    var content = prompt("编辑留言内容:", cell.textContent);
     if (content != null) {
         Send("UpajaxContent&ID=" + id, "Content=" + encodeURIComponent(content), function (text) {
-            if (text == "") cell.innerHTML = content; else alert(text);
+            if (text == "") cell.textContent = content; else alert(text);
         });
     }
     return false;
@@ -85,7 +85,7 @@ function Return(table, id) {
             cell.colSpan = 3;
             table.rows[1].cells[0].rowSpan = 2;
         }
-        row.cells[0].innerHTML = reply;
+        row.cells[0].textContent = reply;
     });
 }
 
