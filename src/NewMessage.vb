@@ -312,10 +312,13 @@ Public Class NewMessage
             Dim dr as OleDbDataReader = mre.Quee(strSql)
             Try
                 if dr("ManagerPass") <> oldPass then
+                    dr.Close
                     Response.Write("<script>alert('更新失败!');history.back();</script>")
                     Response.End       
                 Else
-                    strSql = "Update Managers Set ManagerName = '" & SqlStr(MName) & "', ManagerPass = '" & SqlStr(NewPass1) & "'"
+                    strSql = "Update Managers Set ManagerName = '" & SqlStr(MName) & "', ManagerPass = '" & SqlStr(NewPass1) & "'" & _
+                    " where ManagerName = '" & SqlStr(dr("ManagerName")) & "' and ManagerPass = '" & SqlStr(oldPass) & "'"
+                    dr.Close
                     mre.Insert(strSql)
                     Response.Write("<script>alert('修改成功!');history.back();</script>")
                     Response.End

@@ -210,11 +210,14 @@ Public Class GuestBookTests
         Assert.Contains("两次输入的密码不一样!", answer)
         Assert.Equal("登陆成功!", NewBrowser().Login())
 
+        ' 另一个管理员的帐号不随之改变
+        Process.Start("sqlite3", {Path.Combine(Site.Site, "Data", "GuestBook.db"), "INSERT INTO Managers VALUES ('second', '777777')"}).WaitForExit()
         answer = browser.Post("DataSql.aspx?action=UserUP", "UserName", "newadmin", "Password", "123456", "NewPass1", "abc", "Newpass2", "abc")
         Try
             Assert.Equal("<script>alert('修改成功!');history.back();</script>", answer)
             Assert.Equal("登陆成功!", NewBrowser().Login("newadmin", "abc"))
             Assert.Equal("登陆失败!", NewBrowser().Login())
+            Assert.Equal("登陆成功!", NewBrowser().Login("second", "777777"))
         Finally
             browser.Post("DataSql.aspx?action=UserUP", "UserName", "demoadmin", "Password", "abc", "NewPass1", "123456", "Newpass2", "123456")
         End Try
