@@ -48,6 +48,7 @@ Public Class NewMessage
                 session.Add("Admin",1)
                 Response.Write("登陆成功!")
                 end if
+                MyReader.Close
             Catch ex as Exception
                 Response.Write("登陆失败!")
             End Try
@@ -104,9 +105,11 @@ Public Class NewMessage
         dim dr as OleDbDataReader = mre.Quee(strSql)
         Try
             if dr("IPAddress") <> "" then
+                dr.Close
                 Response.Write("<script>alert('你的IP被禁止!');history.back();</script>")
                 Response.end
             end if
+            dr.Close
         Catch ex as Exception When dr Is Nothing
             
         End Try
@@ -217,6 +220,7 @@ Public Class NewMessage
             mre.Insert(strSql)
             Response.Write(Server.HtmlEncode(Convert.ToString(dr("MesGuest"))) & "<font color=red>(固顶)</font>")
         End if
+        dr.Close
         Response.Expires = 0
         Response.CacheControl = "no-cache"
 
@@ -251,6 +255,7 @@ Public Class NewMessage
                     mre.Insert(strSql)
                     Response.Write("成功锁定!")
                 end if
+                dr.Close
             Catch Ex as Exception
                 strSql = "Insert into IP(IPAddress) values('" & mresult & "')"
                 mre.Insert(strSql)

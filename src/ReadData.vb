@@ -11,21 +11,24 @@ Public Class ReadData
     Public Sub Insert(ByVal strSql As string)
         ConnSQL ' 建立访问链接
         Dim cmd as new OleDbCommand(strSql,conn)	' 建立 Command 对象的实例
-        cmd.ExecuteNonQuery ' 执行SQL
-        cmd.Dispose ' 释放资源
-        conn.Close ' 关闭连接
-        conn.Dispose ' 释放连接
+        Try
+            cmd.ExecuteNonQuery ' 执行SQL
+        Finally
+            cmd.Dispose ' 释放资源
+            conn.Close ' 关闭连接
+            conn.Dispose ' 释放连接
+        End Try
     End Sub
 
     '-- Quee --
     ' 用来查询数据库数据
     ' 数据库链接自动建立和关闭
-    ' 返回数据已打开的 DataReader
+    ' 返回数据已打开的 DataReader, 关闭它时连接随之关闭
     '-- --
     Public Function Quee(ByVal strSql As string) As OleDbDataReader
         ConnSQL ' 建立访问链接
         Dim cmd as new OleDbCommand(strSql,conn)	' 建立 Command 对象的实例
-        Dim dr As OleDbDataReader = cmd.ExecuteReader ' 执行SQL
+        Dim dr As OleDbDataReader = cmd.ExecuteReader(System.Data.CommandBehavior.CloseConnection) ' 执行SQL
         Do While dr.Read() ' 绑定数据
             Quee = dr
             Exit Function

@@ -17,8 +17,8 @@ Namespace Global.System.Data.OleDb
             Return Command.ExecuteNonQuery()
         End Function
 
-        Public Function ExecuteReader() As OleDbDataReader
-            Return New OleDbDataReader(Command.ExecuteReader())
+        Public Function ExecuteReader(ByVal behavior As CommandBehavior) As OleDbDataReader
+            Return New OleDbDataReader(Command.ExecuteReader(behavior))
         End Function
 
         Public Sub Dispose()
