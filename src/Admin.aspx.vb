@@ -262,7 +262,7 @@ Public Class admin
         hShow = hShow & "</tr>"
         hShow = hShow & "<tr bgcolor=""#F2F2F2""> "
         hShow = hShow & "<td height=23  class=""tdbg"">背景颜色</td>"
-        hShow = hShow & "<td height=23 bgcolor=""#F2F2F2""  class=""tdbg""><input name=""Color"" type=""password"" id=""Color"">"
+        hShow = hShow & "<td height=23 bgcolor=""#F2F2F2""  class=""tdbg""><input name=""Color"" type=""text"" id=""Color"">"
         hShow = hShow & "(暂时不支持)</td>"
         hShow = hShow & "</tr>"
         hShow = hShow & "<tr align=""center"" bgcolor=""#F2F2F2"">"

@@ -141,7 +141,7 @@ Public Class NewMessage
         if Not IsUrl(MHomePage) then
             MHomePage = "http://www.guestbook.example"
         else
-            if Lcase(Mid(MHomePage,1,7)) <> "http://" then
+            if Lcase(Mid(MHomePage,1,7)) <> "http://" And Lcase(Mid(MHomePage,1,8)) <> "https://" then
                 MHomePage = "http://" & MHomePage
             end if
         end if
