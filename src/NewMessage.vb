@@ -340,7 +340,7 @@ Public Class NewMessage
     ' 自定义的一些函数在这里..
 
     Private Function IsValidEmail(ByVal email As String) As Boolean
-        Dim names As Array, part As String, 名称 As String
+        Dim names As Array, part As String, letter As String
         Dim i As Int16, c As Int16
         IsValidEmail = True
         names = Split(email, "@") '接用@分成数组
@@ -354,8 +354,8 @@ Public Class NewMessage
                 Exit Function
             End If
             For c = 1 To Len(part) '处理每一个字符
-                名称 = LCase(Mid(part, c, 1))
-                If InStr("abcdefghijklmnopqrstuvwxyz_-.", 名称) <= 0 And Not IsNumeric(名称) Then
+                letter = LCase(Mid(part, c, 1))
+                If InStr("abcdefghijklmnopqrstuvwxyz_-.", letter) <= 0 And Not IsNumeric(letter) Then
                     IsValidEmail = False
                     Exit Function
                 End If
