@@ -104,28 +104,28 @@ Public Class ShowMes
         If dr("MesTop") = True Then
             XP = "<font color=red>(固顶)</font>"
         End If
-        Tstr = "<table width=""778""  cellspacing=""0"" cellpadding=""0"" class=""MainFrame"" id=""table" & i & """>" & Chr(13)
-        Tstr = Tstr & "	<tr>" & Chr(13)
-        Tstr = Tstr & "		<td class=""rightborder"" width=""213"" align=""center""id=Guest" & i & ">" & HtmlText(dr("MesGuest")) & XP & "</td>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder"" width=""525"" height=""25"">主题：<XP>" & HtmlText(dr("MesTitle")) & "</XP></td>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder"" width=""20""><a href=""mailto:" & HtmlText(dr("MesEmail")) & """ target=""" & "_blank" & """><img name=""" & "" & """ src=""" & "Public/Img/gb-mail.gif" & """ width=""" & "16" & """ height=""" & "16" & """ alt=""" & HtmlText(dr("MesEmail")) & """ border=""" & "0" & """/></a></td>" & Chr(13)
-        Tstr = Tstr & "		 <td class=""bottomborder"" width=""20""><a href=""" & HtmlText(dr("MesHomePage")) & """ target=""" & "_blank" & """><img name=""" & "" & """ src=""" & "Public/Img/gb-url.gif" & """ width=""" & "16" & """ height=""" & "16" & """ alt=""" & HtmlText(dr("MesHomePage")) & """ border=""" & "0" & """/></a></td>" & Chr(13)
-        Tstr = Tstr & "	</tr>" & Chr(13)
-        Tstr = Tstr & "	 <tr>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder rightborder"" width=""213"" height=""100"" rowspan=" & td & " align=""" & "center" & """ valign=""" & "top" & """><img src=""" & "Public/Face/" & HtmlText(dr("MesHeadPic")) & ".gif" & """ width=""" & "130" & """  alt=""" & "" & """ /><br/>" & HtmlText(dr("MesIP")) & "</td>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"" id=""Content" & i & """ ondblclick=""" & "return ShowEdit(this," & dr("MesID") & ");" & """>" & HtmlText(dr("MesContent")) & "</td>" & Chr(13)
-        Tstr = Tstr & "	</tr>" & Chr(13)
-        Tstr = Tstr & "	<tr>" & Chr(13)
+        Tstr = "<table width=""778""  cellspacing=""0"" cellpadding=""0"" class=""MainFrame"" id=""table" & i & """>" & vbCr
+        Tstr = Tstr & "	<tr>" & vbCr
+        Tstr = Tstr & "		<td class=""rightborder"" width=""213"" align=""center""id=Guest" & i & ">" & HtmlText(dr("MesGuest")) & XP & "</td>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder"" width=""525"" height=""25"">主题：<XP>" & HtmlText(dr("MesTitle")) & "</XP></td>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder"" width=""20""><a href=""mailto:" & HtmlText(dr("MesEmail")) & """ target=""_blank""><img name="""" src=""Public/Img/gb-mail.gif"" width=""16"" height=""16"" alt=""" & HtmlText(dr("MesEmail")) & """ border=""0""/></a></td>" & vbCr
+        Tstr = Tstr & "		 <td class=""bottomborder"" width=""20""><a href=""" & HtmlText(dr("MesHomePage")) & """ target=""_blank""><img name="""" src=""Public/Img/gb-url.gif"" width=""16"" height=""16"" alt=""" & HtmlText(dr("MesHomePage")) & """ border=""0""/></a></td>" & vbCr
+        Tstr = Tstr & "	</tr>" & vbCr
+        Tstr = Tstr & "	 <tr>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder rightborder"" width=""213"" height=""100"" rowspan=" & td & " align=""center"" valign=""top""><img src=""Public/Face/" & HtmlText(dr("MesHeadPic")) & ".gif"" width=""130""  alt="""" /><br/>" & HtmlText(dr("MesIP")) & "</td>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"" id=""Content" & i & """ ondblclick=""return ShowEdit(this," & dr("MesID") & ");"">" & HtmlText(dr("MesContent")) & "</td>" & vbCr
+        Tstr = Tstr & "	</tr>" & vbCr
+        Tstr = Tstr & "	<tr>" & vbCr
         If td = 2 Then
-            Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"">" & HtmlText(dr("MesReturn")) & "</td>" & Chr(13)
+            Tstr = Tstr & "		<td class=""bottomborder"" colspan=""3"">" & HtmlText(dr("MesReturn")) & "</td>" & vbCr
         End If
-        Tstr = Tstr & "	</tr>" & Chr(13)
-        Tstr = Tstr & "	<tr>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder rightborder"" align=""center"">" & dr("MesAddTime") & "</td>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder""colspan=""2"" align=""right""><a onclick=""ShowEdit(Content" & i & "," & dr("MesID") & ");"">编辑</a>&nbsp;<a ondblclick=""Deltable(table" & i & "," & dr("MesID") & ");"">删除</a>&nbsp; <a ondblclick=""Return(table" & i & "," & dr("MesID") & ");"">回复</a> <a ondblclick=""TopAll(Guest" & i & "," & dr("MesID") & ");"">固顶</a>  <a ondblclick=""LocalIP(" & dr("MesID") & ");"">封锁IP</a></td>" & Chr(13)
-        Tstr = Tstr & "		<td class=""bottomborder"">&nbsp;</td>" & Chr(13)
-        Tstr = Tstr & "	</tr>" & Chr(13)
-        Tstr = Tstr & "</table>" & Chr(13)
+        Tstr = Tstr & "	</tr>" & vbCr
+        Tstr = Tstr & "	<tr>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder rightborder"" align=""center"">" & dr("MesAddTime") & "</td>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder""colspan=""2"" align=""right""><a onclick=""ShowEdit(Content" & i & "," & dr("MesID") & ");"">编辑</a>&nbsp;<a ondblclick=""Deltable(table" & i & "," & dr("MesID") & ");"">删除</a>&nbsp; <a ondblclick=""Return(table" & i & "," & dr("MesID") & ");"">回复</a> <a ondblclick=""TopAll(Guest" & i & "," & dr("MesID") & ");"">固顶</a>  <a ondblclick=""LocalIP(" & dr("MesID") & ");"">封锁IP</a></td>" & vbCr
+        Tstr = Tstr & "		<td class=""bottomborder"">&nbsp;</td>" & vbCr
+        Tstr = Tstr & "	</tr>" & vbCr
+        Tstr = Tstr & "</table>" & vbCr
         TableString = Tstr
     End Function
     Private Function HtmlText(ByVal value As Object) As String
