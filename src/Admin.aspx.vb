@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' Renders the admin console and its parts on one page. The action query parameter chooses which
 ''' part one request returns, and every part shares the same session check.

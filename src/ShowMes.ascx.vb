@@ -1,4 +1,3 @@
-Imports System.Web.UI
 Imports System.Data.OleDb
 
 Public Class ShowMes
